@@ -21,6 +21,9 @@ Public Class XL_DU_LIEU
         End Get
     End Property
     Protected Tap_tin_cuc_bo As FileInfo
+    Public Sub New(ByVal Tap_tin As FileInfo)
+        Tap_tin_cuc_bo = Tap_tin
+    End Sub
     Public Overridable ReadOnly Property Tap_tin() As FileInfo
         Get
             Return Tap_tin_cuc_bo

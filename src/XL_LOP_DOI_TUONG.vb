@@ -279,7 +279,7 @@ Public Class XL_LOP_DOI_TUONG
         Dim Kq As String = ""
         Kq &= "Tạo MBook từ thư mục( nhiều cấp),Xl_Tao_MBook_thu_muc_nhieu_cap"
         Kq &= "//Tạo MBook từ thư mục( đúng 1 cấp),Xl_Tao_MBook_thu_muc_1_cap"
-        Kq &= "//Tạo danh sách MBook  từ thư mục cha ,Xl_Tao_MBook_thu_muc_cha"
+        Kq &= "//Tạo danh sách MBook  từ thư mục cha ,Xl_Tao_MBook_thu_muc_nhieu_cha"
         Return Kq
     End Function
 

@@ -598,7 +598,7 @@ Public Class XL_DOI_TUONG
     End Function
     Protected Shared Function Doc_Thu_muc(ByVal Duong_dan As String) As XL_DOI_TUONG
         Dim Kq As XL_DOI_TUONG
-        Kq = Nothing
+        Kq = Tiep_nhan_thu_muc_phan_cap(Duong_dan)
         Return Kq
     End Function
     Protected Shared Function Doc_He_phuc_vu(ByVal Duong_dan As String) As XL_DOI_TUONG
@@ -969,13 +969,13 @@ Public Class XL_DOI_TUONG
 #Region " Khai nhân tố đặc thù"
 #Region "Lien ket thuan"
     ''' <summary>
-    ''' Rebuilt from the XML on every read. A non-root also receives its root's forward links, so
-    ''' links set on the root apply to every object in the tree.
+    ''' Built from the XML on the first read that finds links, then cached. A non-root also receives
+    ''' its root's forward links, so links set on the root apply to every object in the tree.
     ''' </summary>
     Public Overridable ReadOnly Property Danh_sach_lien_ket_thuan() As ArrayList Implements DT_DOI_TUONG.Danh_sach_lien_ket_thuan
         Get
             Dim Kq As ArrayList
-            Kq = Nothing
+            Kq = Danh_sach_lien_ket_thuan_cuc_bo
             If Kq Is Nothing Then
                 Kq = Khoi_tao_danh_sach_lien_ket_thuan()
 
@@ -1321,8 +1321,8 @@ Public Class XL_DOI_TUONG
 #End Region
     ''' <summary>
     ''' A node is usable only when Cam_su_dung and Da_xoa are both empty. The optional Ngay_bat_dau
-    ''' and Ngay_ket_thuc are read from this object's own element (Nut), not from N, and bound the
-    ''' window inclusively against Today. A date that fails to parse leaves the node usable.
+    ''' and Ngay_ket_thuc of N bound the window inclusively against Today. A date that fails to
+    ''' parse leaves the node usable.
     ''' </summary>
     Protected Overridable Function Kiem_tra_su_dung_nut(ByVal N As System.Xml.XmlElement) As Boolean Implements DT_DOI_TUONG.Kiem_tra_su_dung_nut
         Kiem_tra_su_dung_nut = False
@@ -1333,30 +1333,30 @@ Public Class XL_DOI_TUONG
         End If
         If Kiem_tra_su_dung_nut Then
             If Kiem_tra_su_dung_nut Then
-                If Not Nut.GetAttribute("Ngay_bat_dau") = "" AndAlso Not Nut.GetAttribute("Ngay_ket_thuc") = "" Then
+                If Not N.GetAttribute("Ngay_bat_dau") = "" AndAlso Not N.GetAttribute("Ngay_ket_thuc") = "" Then
                     Dim Ngay_bat_dau, Ngay_ket_thuc As Date
                     Try
-                        Ngay_bat_dau = Date.Parse(Nut.GetAttribute("Ngay_bat_dau"))
-                        Ngay_ket_thuc = Date.Parse(Nut.GetAttribute("Ngay_ket_thuc"))
+                        Ngay_bat_dau = Date.Parse(N.GetAttribute("Ngay_bat_dau"))
+                        Ngay_ket_thuc = Date.Parse(N.GetAttribute("Ngay_ket_thuc"))
                         Kiem_tra_su_dung_nut = (Today >= Ngay_bat_dau AndAlso Today <= Ngay_ket_thuc)
                     Catch ex As Exception
 
                     End Try
 
 
-                ElseIf Not Nut.GetAttribute("Ngay_bat_dau") = "" Then
+                ElseIf Not N.GetAttribute("Ngay_bat_dau") = "" Then
                     Dim Ngay_bat_dau As Date
                     Try
-                        Ngay_bat_dau = Date.Parse(Nut.GetAttribute("Ngay_bat_dau"))
+                        Ngay_bat_dau = Date.Parse(N.GetAttribute("Ngay_bat_dau"))
                         Kiem_tra_su_dung_nut = (Today >= Ngay_bat_dau)
                     Catch ex As Exception
 
                     End Try
 
-                ElseIf Not Nut.GetAttribute("Ngay_ket_thuc") = "" Then
+                ElseIf Not N.GetAttribute("Ngay_ket_thuc") = "" Then
                     Dim Ngay_ket_thuc As Date
                     Try
-                        Ngay_ket_thuc = Date.Parse(Nut.GetAttribute("Ngay_ket_thuc"))
+                        Ngay_ket_thuc = Date.Parse(N.GetAttribute("Ngay_ket_thuc"))
                         Kiem_tra_su_dung_nut = (Today <= Ngay_ket_thuc)
                     Catch ex As Exception
 
@@ -1472,8 +1472,8 @@ Public Class XL_DOI_TUONG
         If Not Kq Is Nothing Then
             Kq.Phat_sinh_con(So_cap, So_con_moi_cap)
         End If
-        If Nguon = "" AndAlso Not Kq Is Nothing Then
-            Nguon = "D:\APS\Thu_nghiem.MBook"
+        If Not Kq Is Nothing Then
+            If Nguon = "" Then Nguon = "D:\APS\Thu_nghiem.MBook"
             Kq.Ghi(Nguon)
         End If
 
@@ -1815,6 +1815,138 @@ Public Class XL_DOI_TUONG
         Dim So_luong As Integer
         So_luong = XL_DOI_TUONG.Ghi_danh_sach()
         MsgBox("Đã ghi " & So_luong & "kết xuất ")
+    End Sub
+
+    Public Overridable Sub Xl_Tra_cuu()
+        Dim Bieu_thuc As String
+        Dim Dt As XL_DOI_TUONG
+        Dim Thong_bao As String
+        Thong_bao = ""
+        Bieu_thuc = InputBox("Biểu thức tra cứu ")
+        For Each Dt In Me.Tra_cuu(Bieu_thuc)
+            Thong_bao &= Dt.Ten_phan_cap & vbNewLine
+        Next
+        If Thong_bao = "" Then Thong_bao = "Không tìm thấy đối tượng nào "
+        MsgBox(Thong_bao)
+    End Sub
+    Public Overridable Sub Xl_Hoc_tap()
+        Xem_du_lieu_chinh(Phim_chinh, "Chưa có phim của ")
+    End Sub
+    Public Overridable Sub Xl_Xem_thao_luan()
+        Xem_du_lieu_chinh(Thao_luan_chinh, "Chưa có thảo luận của ")
+    End Sub
+    Protected Overridable Sub Xem_du_lieu_chinh(ByVal Du_lieu As XL_DU_LIEU, ByVal Thong_bao As String)
+        If Du_lieu Is Nothing Then
+            MsgBox(Thong_bao & Me.Ten)
+        Else
+            Du_lieu.Man_hinh.Show()
+        End If
+    End Sub
+    Public Overridable Sub Xl_Xem_thuoc_tinh_su_dung()
+        MsgBox(Chuoi_thuoc_tinh)
+    End Sub
+    Public Overridable Sub Xl_Xem_thuoc_tinh_quan_tri()
+        MsgBox(Goc.Chuoi_thuoc_tinh)
+    End Sub
+    Public Overridable Sub Xl_Xem_noi_dung()
+        Dim Man_hinh As New Form
+        Man_hinh.Text = Ten_phan_cap
+        Noi_dung_chinh.Xuat_the_hien(Man_hinh)
+        Man_hinh.Show()
+    End Sub
+    Public Overridable Sub Xl_Xem_du_lieu()
+        Dim Man_hinh As New Form
+        Man_hinh.Text = Ten_phan_cap
+        Xuat_danh_sach_du_lieu(Man_hinh)
+        Man_hinh.Show()
+    End Sub
+    Public Overridable Sub Xl_Phat_sinh_chuc_nang()
+        Dim Man_hinh As New Form
+        Dim Danh_sach As New ArrayList
+        Danh_sach.Add(Me)
+        Man_hinh.Text = Ten_phan_cap
+        Man_hinh.Menu = XL_DOI_TUONG.Thuc_don(Danh_sach)
+        Man_hinh.Show()
+    End Sub
+    Public Overridable Sub Xl_Xem_danh_sach_con()
+        MsgBox("Danh sách con của " & Ten & vbNewLine & Chuoi_danh_sach_con)
+    End Sub
+    Public Overridable Sub Xl_Xem_cay_xml_noi_bo()
+        MsgBox(Tao_chuoi(Nut))
+    End Sub
+    Public Overridable Sub Xl_Xem_lien_ket_thuan()
+        MsgBox("Liên kết thuận của " & Ten & vbNewLine & Chuoi_danh_sach_lien_ket_thuan)
+    End Sub
+    Public Overridable Sub Xl_Xem_lien_ket_nghich()
+        MsgBox("Liên kết nghịch của " & Ten & vbNewLine & Chuoi_danh_sach_lien_ket_nghich)
+    End Sub
+    Public Overridable Sub Xl_Xem_lien_ket_thuan_chua_su_dung()
+        Dim Nut_lien_ket As System.Xml.XmlElement
+        Dim Thong_bao As String
+        Thong_bao = "Liên kết thuận chưa sử dụng của " & Ten & vbNewLine
+        For Each Nut_lien_ket In Danh_sach_nut_lien_ket_thuan
+            If Not Kiem_tra_su_dung_nut(Nut_lien_ket) Then Thong_bao &= Chuoi_thuoc_tinh_nut(Nut_lien_ket)
+        Next
+        MsgBox(Thong_bao)
+    End Sub
+    Public Overridable Sub Xl_Xem_lien_ket_khong_thanh_cong()
+        Dim Nut_lien_ket As System.Xml.XmlElement
+        Dim Thong_bao As String
+        Thong_bao = "Liên kết không thành công của " & Ten & vbNewLine
+        For Each Nut_lien_ket In Danh_sach_nut_lien_ket_thuan
+            If Kiem_tra_su_dung_nut(Nut_lien_ket) AndAlso Tim_doi_tuong(Nut_lien_ket.GetAttribute("Ma_so")) Is Nothing Then
+                Thong_bao &= Chuoi_thuoc_tinh_nut(Nut_lien_ket)
+            End If
+        Next
+        MsgBox(Thong_bao)
+    End Sub
+    Public Overridable Sub Xl_Xem_thong_ke()
+        MsgBox("Kích thước " & Kich_thuoc & vbNewLine & "Tổng số đối tượng " & Tong_so_doi_tuong)
+    End Sub
+    Public Overridable Sub Xl_Hieu_chinh_duong_dan()
+        Dim Duong_dan As String
+        Duong_dan = InputBox("Thư mục cơ sở ", , Me.Thu_muc_co_so)
+        If Not Duong_dan.Trim = "" Then Me.Thu_muc_co_so = Duong_dan.Trim
+    End Sub
+    Public Overridable Sub Xl_Gan_thuoc_tinh()
+        Dim Chuoi As String
+        Dim Vi_tri As Integer
+        Chuoi = InputBox("Thuộc tính (Ten=Gia_tri) ")
+        Vi_tri = Chuoi.IndexOf("=")
+        If Vi_tri > 0 AndAlso Not Chuoi.Substring(0, Vi_tri).Trim = "" Then
+            Thuoc_tinh(Chuoi.Substring(0, Vi_tri).Trim) = Chuoi.Substring(Vi_tri + 1)
+        Else
+            MessageBox.Show("Thuộc tính không hợp lệ ")
+        End If
+    End Sub
+    Public Overridable Sub Xl_Bo_sung_doi_tuong_con()
+        Dim Ma_so_con As String
+        Dim Con As XL_DOI_TUONG
+        Ma_so_con = InputBox("Mã số đối tượng con ")
+        Con = Tim_doi_tuong(Ma_so_con)
+        If Not Con Is Nothing AndAlso Bo_sung_con(Con) Then
+            Cap_nhat_the_hien_con(Con)
+        Else
+            MessageBox.Show("Không bổ sung được " & Ma_so_con)
+        End If
+    End Sub
+    Public Overridable Sub Xl_Bo_sung_lien_ket_thuan()
+        Dim Ma_so_lien_ket As String
+        Dim Doi_tuong As XL_DOI_TUONG
+        Ma_so_lien_ket = InputBox("Mã số liên kết thuận ")
+        Doi_tuong = Tim_doi_tuong(Ma_so_lien_ket)
+        If Doi_tuong Is Nothing OrElse Not Bo_sung_lien_ket_thuan(Doi_tuong) Then
+            MessageBox.Show("Không bổ sung được liên kết thuận " & Ma_so_lien_ket)
+        End If
+    End Sub
+    Public Overridable Sub Xl_Bo_sung_lien_ket_nghich()
+        Dim Ma_so_lien_ket As String
+        Dim Doi_tuong As XL_DOI_TUONG
+        Ma_so_lien_ket = InputBox("Mã số liên kết nghịch ")
+        Doi_tuong = Tim_doi_tuong(Ma_so_lien_ket)
+        If Doi_tuong Is Nothing OrElse Not Bo_sung_lien_ket_nghich(Doi_tuong) Then
+            MessageBox.Show("Không bổ sung được liên kết nghịch " & Ma_so_lien_ket)
+        End If
     End Sub
 
 #End Region
@@ -2398,9 +2530,9 @@ Public Class XL_DOI_TUONG
 
     Public Overridable Function Tao_thu_muc_tu_goc() As Integer
         If Su_dung_duong_dan_MBook Then
-            Tao_thu_muc_phan_cap_tu_goc()
+            Tao_thu_muc_tu_goc = Tao_thu_muc_phan_cap_tu_goc()
         Else
-            Tao_thu_muc_MBook_tu_goc()
+            Tao_thu_muc_tu_goc = Tao_thu_muc_MBook_tu_goc()
         End If
     End Function
 #End Region
