@@ -194,7 +194,7 @@ Public Class XL_DU_LIEU
             .CheckPathExists = True
             .Title = "Lưu ra tập tin"
             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
-                Me.Tap_tin.CopyTo(Hop_thoai.FileName)
+                Me.Tap_tin.CopyTo(Hop_thoai.FileName, True)
             End If
         End With
     End Sub

@@ -47,6 +47,8 @@ Module Chuong_trinh
     End Sub
 
     Private Sub Xem_doi_tuong(ByVal Doi_tuong As XL_DOI_TUONG)
+        ' Mono giữ liên kết dữ liệu đã xóa: mỗi đối tượng thể hiện trong khung nội dung mới
+        Th_Noi_dung.Controls.Clear()
         Doi_tuong.Noi_dung_chinh.Xuat_the_hien(Th_Noi_dung)
         Doi_tuong.Xuat_danh_sach_du_lieu(Th_Du_lieu)
     End Sub
