@@ -19,11 +19,11 @@ Public Class TH_THUC_DON_DONG
 
     Protected Shared Function Tao_chuc_nang_dong(ByVal Chuoi As String) As System.Windows.Forms.ToolStripMenuItem
         Dim Muc_chuc_nang As New System.Windows.Forms.ToolStripMenuItem
-        ' Every entry needs a comma, or reading Mang_con(1) throws. Text after a second comma is
-        ' ignored.
-        Dim Mang_con() As String = Chuoi.Split(New Char() {","c})
-        Muc_chuc_nang.Text = Mang_con(0)
-        Muc_chuc_nang.Tag = Mang_con(1)
+        ' Every entry needs a comma, or Substring throws. The action follows the last comma, so a
+        ' label may hold commas, such as a path.
+        Dim Vi_tri As Integer = Chuoi.LastIndexOf(","c)
+        Muc_chuc_nang.Text = Chuoi.Substring(0, Vi_tri)
+        Muc_chuc_nang.Tag = Chuoi.Substring(Vi_tri + 1)
 
         '-- Đăng ký xử lý sự kiện
         AddHandler Muc_chuc_nang.Click, AddressOf Xl_Bien_co

@@ -126,7 +126,7 @@ Public Class XL_DU_LIEU
             Ketqua = "PDF"
         ElseIf Phan_mo_rong = ".ZIP" Or Phan_mo_rong = ".RAR" Then
             Ketqua = "ZIP"
-        ElseIf ".WMF.JPG.BMP.GIF.ICO.PNG.CDR.AI.INDD".Contains(Phan_mo_rong) Then
+        ElseIf Phan_mo_rong <> "" AndAlso ".WMF.JPG.BMP.GIF.ICO.PNG.CDR.AI.INDD.".Contains(Phan_mo_rong & ".") Then
             Ketqua = "HINH"
         Else
             Ketqua = "DU_LIEU"

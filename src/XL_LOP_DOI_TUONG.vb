@@ -138,7 +138,7 @@ Public Class XL_LOP_DOI_TUONG
     ''' <summary>
     ''' Built once and cached, so classes registered after the first read never show up as children.
     ''' The build also sets Cha on each child, which leaves Cha as Nothing until the parent's list
-    ''' has been read.
+    ''' has been read; a non-root's list is cached only once its Cha is set.
     ''' </summary>
     Public Overridable ReadOnly Property Danh_sach_con() As ArrayList
         Get
@@ -151,7 +151,7 @@ Public Class XL_LOP_DOI_TUONG
                         Lopdoituong.Cha_cuc_bo = Me
                     End If
                 Next
-                Danh_sach_con_cuc_bo = Kq
+                If La_goc OrElse Not Cha Is Nothing Then Danh_sach_con_cuc_bo = Kq
             End If
             Return Kq
         End Get
@@ -160,8 +160,8 @@ Public Class XL_LOP_DOI_TUONG
     ''' <summary>
     ''' A class is accepted only if its nearest registered base is this entry. For example, with A,
     ''' B:A and C:B registered, C is a child of B, not of A. Any registered base outside Tap_hop_cha
-    ''' rejects it. So the parent's Danh_sach_con has to be read before this one, or the ancestors
-    ''' are missing from Tap_hop_cha and deeper classes get rejected.
+    ''' rejects it. So until the parent's Danh_sach_con has been read, the ancestors are missing from
+    ''' Tap_hop_cha and deeper classes get rejected.
     ''' </summary>
     Protected Function Kiem_tra_bo_sung_con(ByVal Con As XL_LOP_DOI_TUONG) As Boolean
         Dim Kq As Boolean = Con.Lop.IsSubclassOf(Lop)

@@ -1160,9 +1160,9 @@ Public Class XL_DOI_TUONG
         If Xoa_lien_ket_thuan Then
             Me.Danh_sach_lien_ket_thuan.Remove(Lien_ket_thuan)
             Me.Loai_tru_lien_ket_nghich(Lien_ket_thuan)
-            ' The link element is kept and only marked, so Kiem_tra_su_dung_nut skips it on
+            ' The link element in use is kept and only marked, so Kiem_tra_su_dung_nut skips it on
             ' reload.
-            Nut_xoa = Nut.SelectSingleNode("*[@Ma_so=" & Chuoi_XPath(Lien_ket_thuan.Ma_so()) & " ]")
+            Nut_xoa = Nut.SelectSingleNode("*[@Ma_so=" & Chuoi_XPath(Lien_ket_thuan.Ma_so()) & " and not(@Da_xoa)]")
             If Not Nut_xoa Is Nothing Then
                 Nut_xoa.SetAttribute("Da_xoa", 1)
                 Nut_xoa.SetAttribute("Ngay_xoa", Now)
@@ -1740,6 +1740,7 @@ Public Class XL_DOI_TUONG
         Dim Thong_bao As String
         Thong_bao = ""
         Duong_dan = InputBox("Danh sách con ")
+        If Duong_dan.Trim = "" Then Exit Sub
         Danh_sach_ten = Me.Bo_sung_danh_sach_con(Duong_dan)
         Cap_nhat_the_hien_con(Danh_sach_ten)
         If Danh_sach_ten.Count = 0 Then
@@ -1782,13 +1783,13 @@ Public Class XL_DOI_TUONG
         End If
     End Sub
     ''' <summary>
-    ''' The parent is selected before the node is removed, so the selection lands on the parent.
+    ''' The parent, if any, is selected before the node is removed, so the selection lands on it.
     ''' </summary>
     Protected Overridable Sub Cap_Nhat_the_hien_xoa()
         Dim Nut_cha As TreeNode
         If Not Th_nut Is Nothing Then
             Nut_cha = Th_nut.Parent
-            Nut_cha.TreeView.SelectedNode = Nut_cha
+            If Not Nut_cha Is Nothing Then Nut_cha.TreeView.SelectedNode = Nut_cha
             Th_nut.Remove()
             Th_nut = Nothing
         End If
@@ -2961,12 +2962,15 @@ Public Class XL_DOI_TUONG
                     Kq = XL_DOI_TUONG.Tao_goc(Thu_muc.FullName, Ten_con, Ten_the)
                 End If
             End If
+            If Kq Is Nothing Then Return Kq
 
             If Nhieu_cap Then
                 For Each Thu_muc_tmp In Thu_muc.GetDirectories
                     Nut = Doc_Goc(Thu_muc_tmp, Ten_the, True)
-                    Nut_tmp = Kq.OwnerDocument.ImportNode(Nut, True)
-                    Kq.AppendChild(Nut_tmp)
+                    If Not Nut Is Nothing Then
+                        Nut_tmp = Kq.OwnerDocument.ImportNode(Nut, True)
+                        Kq.AppendChild(Nut_tmp)
+                    End If
                 Next
             End If
 

@@ -36,6 +36,8 @@ Public Class Lien_ket_Tests
         Assert.True(E.Bo_sung_lien_ket_nghich(A))
         Assert.Equal({D, E}, A.Lien_ket_thuan("TU").ToArray)
         Assert.True(E.Xoa_lien_ket_nghich(A))
+        Assert.True(E.Bo_sung_lien_ket_nghich(A))
+        Assert.True(E.Xoa_lien_ket_nghich(A))
         Assert.Empty(E.Lien_ket_nghich("BAI"))
 
         Dim Tap_tin_dich As String = Path.Combine(Dich.Thu_muc_co_so, "Dich.MBook")

@@ -27,6 +27,13 @@ Public Class Lop_Tests
         Dim Ds As New ListView
         XL_LOP_DOI_TUONG.Xuat_danh_sach(Ds, New ArrayList({A, B}))
         Assert.Equal("Lop_B", Ds.Items(1).Text)
+
+        ' Lớp con đăng ký trước lớp cha: tra cứu theo tên không làm mất lớp cháu.
+        Dim E As XL_LOP_DOI_TUONG = XL_LOP_DOI_TUONG.Khoi_tao(GetType(Lop_E))
+        XL_LOP_DOI_TUONG.Khoi_tao(GetType(Lop_D))
+        Dim F As XL_LOP_DOI_TUONG = XL_LOP_DOI_TUONG.Khoi_tao(GetType(Lop_F))
+        Assert.Same(F, XL_LOP_DOI_TUONG.Tim_lop_doi_tuong("Lop_F"))
+        Assert.Equal({F}, E.Danh_sach_con.ToArray)
     End Sub
 
     <Fact>
@@ -54,6 +61,14 @@ Public Class Lop_B
 End Class
 Public Class Lop_C
     Inherits Lop_B
+End Class
+Public Class Lop_D
+End Class
+Public Class Lop_E
+    Inherits Lop_D
+End Class
+Public Class Lop_F
+    Inherits Lop_E
 End Class
 Public Class Lop_P
 End Class

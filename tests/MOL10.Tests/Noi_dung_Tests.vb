@@ -13,6 +13,8 @@ Public Class Noi_dung_Tests
             File.WriteAllText(Tm & Thu_muc & "/Doi_tuong.xml", "<DOI_TUONG Ten='Ten" & Thu_muc.Replace("/", "_") & "' />")
         Next
         File.WriteAllText(Tm & "/B/Van_ban.html", "<p>Xin chào</p>")
+        ' Thư mục không có Doi_tuong.xml không là đối tượng, và không làm mất các thư mục khác.
+        Directory.CreateDirectory(Tm & "/Anh/Nho")
         Khoi_tao_lop()
         Return Tm
     End Function
