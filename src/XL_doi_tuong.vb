@@ -1054,12 +1054,11 @@ Public Class XL_DOI_TUONG
 
     Public Overridable Function Bo_sung_con(ByVal Con As XL_DOI_TUONG) As Boolean
         Dim Bo_sung_duoc As Boolean
-        Dim Nut_con As System.Xml.XmlElement
 
         Bo_sung_duoc = Kiem_tra_bo_sung_con(Con)
 
         If Bo_sung_duoc Then
-            Nut_con = Tao_nut_con(Con)
+            Tao_nut_con(Con)
             If Danh_sach_con_cuc_bo Is Nothing Then
                 Danh_sach_con_cuc_bo = New ArrayList
             End If
@@ -1101,12 +1100,11 @@ Public Class XL_DOI_TUONG
     End Function
     Public Overridable Function Bo_sung_lien_ket_thuan(ByVal Lien_ket_thuan As XL_DOI_TUONG) As Boolean
         Dim Bo_sung_duoc As Boolean
-        Dim Nut_lien_ket_thuan As System.Xml.XmlElement
 
         Bo_sung_duoc = Kiem_tra_bo_sung_lien_ket_thuan(Lien_ket_thuan)
 
         If Bo_sung_duoc Then
-            Nut_lien_ket_thuan = Tao_nut_lien_ket_thuan(Lien_ket_thuan)
+            Tao_nut_lien_ket_thuan(Lien_ket_thuan)
             If Danh_sach_lien_ket_thuan_cuc_bo Is Nothing Then
                 Danh_sach_lien_ket_thuan_cuc_bo = New ArrayList
             End If
@@ -1695,18 +1693,14 @@ Public Class XL_DOI_TUONG
 
     Public Overridable Sub Xl_Cap_nhat_noi_dung()
         Dim Duong_dan As String
-        Dim Ten_tap_tin As String
-        Ten_tap_tin = ""
         Duong_dan = LT_TAP_TIN.Chon_tap_tin_doc(Me.Thu_muc_co_so, ".html")
         Me.Noi_dung_chinh.Chuoi = LT_TAP_TIN.Doc_van_ban(Duong_dan, False)
     End Sub
     Public Overridable Sub Xl_Bo_sung_du_lieu()
         Dim Duong_dan As String
         Dim Tap_tin As System.IO.FileInfo
-        Dim Ten_tap_tin As String
         Dim Thong_bao As String
 
-        Ten_tap_tin = ""
         Duong_dan = LT_TAP_TIN.Chon_tap_tin_doc(Me.Thu_muc_co_so, "")
         Tap_tin = New System.IO.FileInfo(Duong_dan)
         ' Keeps the file's own name and overwrites any file of that name.
@@ -1721,9 +1715,7 @@ Public Class XL_DOI_TUONG
     Public Overridable Sub Xl_Cap_nhat_phim()
         Dim Duong_dan As String
         Dim Tap_tin As System.IO.FileInfo
-        Dim Ten_tap_tin As String
         Dim Thong_bao As String
-        Ten_tap_tin = ""
         Duong_dan = LT_TAP_TIN.Chon_tap_tin_doc(Me.Thu_muc_co_so, "wmv")
         Tap_tin = New System.IO.FileInfo(Duong_dan)
         ' The chosen video is always stored as Phim.wmv in this object's folder, replacing any
@@ -2594,7 +2586,6 @@ Public Class XL_DOI_TUONG
     End Function
     Public Shared Function Tra_cuu_doi_tuong_theo_ten(ByVal Chuoi_ten As String, ByVal Loai As String) As ArrayList
         Dim Kq As ArrayList
-        Kq = New ArrayList
         Dim Danh_sach As ArrayList
         Danh_sach = XL_DOI_TUONG.Danh_sach(Loai)
         Kq = XL_DOI_TUONG.Tra_cuu_doi_tuong_theo_ten(Chuoi_ten, Danh_sach)
@@ -2987,10 +2978,6 @@ Public Class XL_DOI_TUONG
     End Function
 
     Private Shared Sub Tao_nut_du_lieu_tu_thu_muc(ByVal Kq As System.Xml.XmlElement, ByVal Thu_muc As System.IO.DirectoryInfo)
-        Dim Nut_tmp As System.Xml.XmlElement
-        Dim Chuoi As String
-        Nut_tmp = Nothing
-        Chuoi = Thu_muc.FullName
         For Each Tap_tin As System.IO.FileInfo In Thu_muc.GetFiles
             ' "Van_ban.htm" also matches "Van_ban.html", so the first test alone decides. Names
             ' such as "Cu_Van_ban.html" match too.
