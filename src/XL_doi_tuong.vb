@@ -2966,7 +2966,7 @@ Public Class XL_DOI_TUONG
             End If
 
 
-            Tao_nut_du_lieu_tu_thu_muc(Kq, Thu_muc)
+            Tao_nut_noi_dung_tu_thu_muc(Kq, Thu_muc)
 
 
         Catch ex As Exception
@@ -2977,19 +2977,19 @@ Public Class XL_DOI_TUONG
         Return Kq
     End Function
 
-    Private Shared Sub Tao_nut_du_lieu_tu_thu_muc(ByVal Kq As System.Xml.XmlElement, ByVal Thu_muc As System.IO.DirectoryInfo)
+    Private Shared Sub Tao_nut_noi_dung_tu_thu_muc(ByVal Nut As System.Xml.XmlElement, ByVal Thu_muc As System.IO.DirectoryInfo)
         For Each Tap_tin As System.IO.FileInfo In Thu_muc.GetFiles
             ' "Van_ban.htm" also matches "Van_ban.html", so the first test alone decides. Names
             ' such as "Cu_Van_ban.html" match too.
             If Tap_tin.Name.Contains("Van_ban.html") Or Tap_tin.Name.Contains("Van_ban.htm") Then
-                Tao_nut_noi_dung_Tap_tin(Kq, Tap_tin)
+                Tao_nut_noi_dung_Tap_tin(Nut, Tap_tin)
             End If
         Next
 
 
     End Sub
 
-    Private Shared Sub Tao_nut_noi_dung_Tap_tin(ByVal Kq As System.Xml.XmlElement, ByVal Tap_tin As System.IO.FileInfo)
+    Private Shared Sub Tao_nut_noi_dung_Tap_tin(ByVal Nut As System.Xml.XmlElement, ByVal Tap_tin As System.IO.FileInfo)
         Dim Chuoi, Duong_dan As String
         Dim Nut_cdata As Xml.XmlCDataSection
         Chuoi = ""
@@ -3002,11 +3002,11 @@ Public Class XL_DOI_TUONG
         ' Each matched file adds two CDATA sections, its text and then an empty one.
         ' Danh_sach_nut_noi_dung collects both, so the first file's text becomes the first content
         ' item.
-        Nut_cdata = Kq.OwnerDocument.CreateCDataSection(Chuoi)
-        Kq.AppendChild(Nut_cdata)
+        Nut_cdata = Nut.OwnerDocument.CreateCDataSection(Chuoi)
+        Nut.AppendChild(Nut_cdata)
         Chuoi = ""
-        Nut_cdata = Kq.OwnerDocument.CreateCDataSection(Chuoi)
-        Kq.AppendChild(Nut_cdata)
+        Nut_cdata = Nut.OwnerDocument.CreateCDataSection(Chuoi)
+        Nut.AppendChild(Nut_cdata)
     End Sub
 
     ''' <summary>
