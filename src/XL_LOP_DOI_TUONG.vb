@@ -361,9 +361,9 @@ Public Class XL_LOP_DOI_TUONG
                                 Optional ByVal Co_lien_ket_thuan As Boolean = False, _
                                 Optional ByVal Co_lien_ket_nghich As Boolean = False, _
                                 Optional ByVal Tdd As ContextMenuStrip = Nothing)
-        Dim Dstg_ht As New ArrayList
-        Dstg_ht.Add(Me)
-        Xuat_danh_sach(Cay, Dstg_ht, Co_con, Co_lien_ket_thuan, Co_lien_ket_nghich, Tdd)
+        Dim Danh_sach As New ArrayList
+        Danh_sach.Add(Me)
+        Xuat_danh_sach(Cay, Danh_sach, Co_con, Co_lien_ket_thuan, Co_lien_ket_nghich, Tdd)
     End Sub
 
     ' Cây
