@@ -212,7 +212,7 @@ Public Class XL_DU_LIEU
         Dim Ketqua As Size = Kich_thuoc_man_hinh_noi_dung_cuc_bo
         ' A size of (0,0) means not yet computed. Any other value is reused without reading the
         ' setting again.
-        If Ketqua = New Size(0, 0) Then
+        If Ketqua = Size.Empty Then
             Dim Chuoi_man_hinh_noi_dung As String
             Dim Kich_thuoc_mang As String()
             'Lưu trữ cả khuôn khổ và kích thước
