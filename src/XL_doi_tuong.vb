@@ -2979,7 +2979,7 @@ Public Class XL_DOI_TUONG
 
     Private Shared Sub Tao_nut_noi_dung_tu_thu_muc(ByVal Nut As System.Xml.XmlElement, ByVal Thu_muc As System.IO.DirectoryInfo)
         For Each Tap_tin As System.IO.FileInfo In Thu_muc.GetFiles
-            ' "Van_ban.htm" also matches "Van_ban.html", so the first test alone decides. Names
+            ' "Van_ban.htm" also matches "Van_ban.html", so the second test alone decides. Names
             ' such as "Cu_Van_ban.html" match too.
             If Tap_tin.Name.Contains("Van_ban.html") Or Tap_tin.Name.Contains("Van_ban.htm") Then
                 Tao_nut_noi_dung_Tap_tin(Nut, Tap_tin)
