@@ -1330,39 +1330,37 @@ Public Class XL_DOI_TUONG
             Kiem_tra_su_dung_nut = True
         End If
         If Kiem_tra_su_dung_nut Then
-            If Kiem_tra_su_dung_nut Then
-                If Not N.GetAttribute("Ngay_bat_dau") = "" AndAlso Not N.GetAttribute("Ngay_ket_thuc") = "" Then
-                    Dim Ngay_bat_dau, Ngay_ket_thuc As Date
-                    Try
-                        Ngay_bat_dau = Date.Parse(N.GetAttribute("Ngay_bat_dau"))
-                        Ngay_ket_thuc = Date.Parse(N.GetAttribute("Ngay_ket_thuc"))
-                        Kiem_tra_su_dung_nut = (Today >= Ngay_bat_dau AndAlso Today <= Ngay_ket_thuc)
-                    Catch ex As Exception
+            If Not N.GetAttribute("Ngay_bat_dau") = "" AndAlso Not N.GetAttribute("Ngay_ket_thuc") = "" Then
+                Dim Ngay_bat_dau, Ngay_ket_thuc As Date
+                Try
+                    Ngay_bat_dau = Date.Parse(N.GetAttribute("Ngay_bat_dau"))
+                    Ngay_ket_thuc = Date.Parse(N.GetAttribute("Ngay_ket_thuc"))
+                    Kiem_tra_su_dung_nut = (Today >= Ngay_bat_dau AndAlso Today <= Ngay_ket_thuc)
+                Catch ex As Exception
 
-                    End Try
+                End Try
 
 
-                ElseIf Not N.GetAttribute("Ngay_bat_dau") = "" Then
-                    Dim Ngay_bat_dau As Date
-                    Try
-                        Ngay_bat_dau = Date.Parse(N.GetAttribute("Ngay_bat_dau"))
-                        Kiem_tra_su_dung_nut = (Today >= Ngay_bat_dau)
-                    Catch ex As Exception
+            ElseIf Not N.GetAttribute("Ngay_bat_dau") = "" Then
+                Dim Ngay_bat_dau As Date
+                Try
+                    Ngay_bat_dau = Date.Parse(N.GetAttribute("Ngay_bat_dau"))
+                    Kiem_tra_su_dung_nut = (Today >= Ngay_bat_dau)
+                Catch ex As Exception
 
-                    End Try
+                End Try
 
-                ElseIf Not N.GetAttribute("Ngay_ket_thuc") = "" Then
-                    Dim Ngay_ket_thuc As Date
-                    Try
-                        Ngay_ket_thuc = Date.Parse(N.GetAttribute("Ngay_ket_thuc"))
-                        Kiem_tra_su_dung_nut = (Today <= Ngay_ket_thuc)
-                    Catch ex As Exception
+            ElseIf Not N.GetAttribute("Ngay_ket_thuc") = "" Then
+                Dim Ngay_ket_thuc As Date
+                Try
+                    Ngay_ket_thuc = Date.Parse(N.GetAttribute("Ngay_ket_thuc"))
+                    Kiem_tra_su_dung_nut = (Today <= Ngay_ket_thuc)
+                Catch ex As Exception
 
-                    End Try
-
-                End If
+                End Try
 
             End If
+
         End If
     End Function
     ''' <summary>
